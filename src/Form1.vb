@@ -7,7 +7,7 @@ Imports System.Text
 Imports Newtonsoft.Json
 
 Public Class Form1
-    Dim mandi_api_urlname As String = "https://sync.example/mandi/upload13/"
+    Dim mandi_api_urlname As String = System.Configuration.ConfigurationManager.AppSettings("mandi_api_urlname")
 
     Dim GetDataBasePath As String
     Dim GetSoftwareName As String
@@ -101,6 +101,7 @@ Public Class Form1
             ' Must run first: it opens cnDAO and sets the company id, the financial start date and
             ' the club-entry flag that every later step reads. If Printing3 has no row, none of
             ' these are set.
+            cnDAOPrinting = de.OpenDatabase(Application.StartupPath & "\Printing.mdb", False, False, "MS Access;PWD=" + "YOUR_DB_PASSWORD")
             OpenComapines()
 
             GetLastSynch()
