@@ -665,9 +665,9 @@ Public Class Form1
 
         Rs = cnDAO.OpenRecordset("SELECT Top 1 EntryDate from [Transaction] Where [TransactionType] IN('Sale','DailySale','Quick Sale')  Order By EntryDate Desc")
         If Rs.EOF = False Then
-            dt = Format(Rs!EntryDate, "dd-MM-yyyy")
+            dt = Rs!EntryDate
         Else
-            dt = Format(Now, "dd-MM-yyyy")
+            dt = Now
         End If
         Rs.Close()
 

@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Net
 Imports System.Reflection
@@ -184,6 +185,17 @@ Public Class Form1Tests
         Assert.Equal(4.0, CDbl(row("ng")))
         Assert.Equal(20.0, CDbl(row("ea")))
         Assert.Equal(120.0, CDbl(row("na")))
+
+        ' The same day where dates are month first.
+        server.Posts.Clear()
+        Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+        Try
+            form.GetJsonDaySummary()
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal("03-12-2026", CStr(Posted("daysummary_sync.php").Single()("dt")))
     End Sub
 
     <Fact>
