@@ -16,6 +16,7 @@ Public Class Form1
     Dim GetFinFromDate As String
     Dim GetClubEntry As String
     Dim GetSeverCompanyID As String
+    Dim UploadFailed As Boolean
 
     Public Function OpenComapines()
         Try
@@ -129,9 +130,9 @@ Public Class Form1
             GetJsonStock()
 
             ' Reached only if no step throws. Errors from HTTP calls are caught and shown inside
-            ' PostJson, and the remaining uploads still run. Any other exception skips every
-            ' upload after the failing step.
-            MsgBox("Data Upload Sucessfully", MsgBoxStyle.Information, "")
+            ' PostJson, and the remaining uploads still run, but success is then not shown. Any
+            ' other exception skips every upload after the failing step.
+            If Not UploadFailed Then MsgBox("Data Upload Sucessfully", MsgBoxStyle.Information, "")
             End
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -171,7 +172,9 @@ Public Class Form1
         Catch ex As WebException
             ' With a response, such as an HTTP error status, the server's body is shown and
             ' returned. Without one, such as a connection failure, only the exception message is
-            ' returned. Exceptions other than WebException reach the caller.
+            ' returned. Either way the run no longer reports success. Exceptions other than
+            ' WebException reach the caller.
+            UploadFailed = True
             Dim response As WebResponse = ex.Response
             If Not response Is Nothing Then
                 Using respStream As StreamReader = New StreamReader(response.GetResponseStream())
