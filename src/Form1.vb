@@ -29,7 +29,7 @@ Public Class Form1
                 GetFinFromDate = Rs!T22 & ""
                 ' GetClubEntry is a String, so the 0 or the N2 value is stored as text and
                 ' compared with Val when used.
-                GetClubEntry = IIf(Rs!N2 Is NULL, 0, Rs!N2)
+                GetClubEntry = IIf(Rs!N2 Is DBNull.Value, 0, Rs!N2)
 
                 cnDAO = de.OpenDatabase(GetDataBasePath, False, False, "MS Access;PWD=" + "YOUR_DB_PASSWORD")
             End If
@@ -59,10 +59,10 @@ Public Class Form1
             AccBal = 0
             rsBal = cnDAO.OpenRecordset("Select  Sum(Amount1) as a From Ledger Where  AccountID=" & rs!AccountID & "")
             If rsBal.EOF = False Then
-                AccBal = IIf(rs!OpBal1 Is NULL, 0, rs!OpBal1) + IIf(rsBal!A Is NULL, 0, rsBal!A)
+                AccBal = IIf(rs!OpBal1 Is DBNull.Value, 0, rs!OpBal1) + IIf(rsBal!A Is DBNull.Value, 0, rsBal!A)
             End If
             rsBal.Close()
-            cnDAO.Execute("Update Account Set Amount1=" & Val(AccBal) & " Where AccountID=" & IIf(rs!AccountID Is NULL, 0, rs!AccountID) & "")
+            cnDAO.Execute("Update Account Set Amount1=" & Val(AccBal) & " Where AccountID=" & IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID) & "")
             rs.MoveNext()
         End While
         rs.Close()
@@ -381,9 +381,9 @@ Public Class Form1
             Balance = 0
 
             If rs!DC = "D" Then
-                Balance = IIf(rs!OpBal Is NULL, 0, rs!OpBal)
+                Balance = IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal)
             Else
-                Balance = -Val(IIf(rs!OpBal Is NULL, 0, rs!OpBal))
+                Balance = -Val(IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal))
             End If
 
             ' DC Desc puts "D" rows before "C" rows on the same date, which sets the order the
@@ -398,9 +398,9 @@ Public Class Form1
                 product("vid") = 0
                 product("companyid") = GetSeverCompanyID
                 product("tt") = rs1!TranType
-                product("ai") = IIf(rs!AccountID Is NULL, 0, rs!AccountID)
+                product("ai") = IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID)
                 product("an") = CleanLicString(rs!AccountName) & ""
-                product("amt") = IIf(rs1!A Is NULL, 0, rs1!A)
+                product("amt") = IIf(rs1!A Is DBNull.Value, 0, rs1!A)
                 product("dc") = rs1!DC & ""
                 product("ot5") = ""
 
@@ -483,9 +483,9 @@ Public Class Form1
             Balance = 0
 
             If rs!DC = "D" Then
-                Balance = IIf(rs!OpBal Is NULL, 0, rs!OpBal)
+                Balance = IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal)
             Else
-                Balance = -Val(IIf(rs!OpBal Is NULL, 0, rs!OpBal))
+                Balance = -Val(IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal))
             End If
 
             rs1 = cnDAO.OpenRecordset("Select * from Ledger Where AccountID=" & rs!AccountID & " Order By EntryDate,Voucherid")
@@ -497,9 +497,9 @@ Public Class Form1
                 product("vid") = IIf(IsDBNull(rs1!vid), 0, rs1!vid)
                 product("companyid") = GetSeverCompanyID
                 product("tt") = rs1!TranType & ""
-                product("ai") = IIf(rs!AccountID Is NULL, 0, rs!AccountID)
+                product("ai") = IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID)
                 product("an") = CleanLicString(rs!AccountName & "") & ""
-                product("amt") = IIf(rs1!Amount Is NULL, 0, rs1!Amount)
+                product("amt") = IIf(rs1!Amount Is DBNull.Value, 0, rs1!Amount)
                 product("dc") = rs1!DC & ""
                 product("ot5") = CleanLicString(rs!OT5 & "") & ""
                 product("om6") = CleanLicString(rs1!ShortNarration) & ""
@@ -558,14 +558,14 @@ Public Class Form1
         rs = cnDAO.OpenRecordset("Select * from Account Where AccountsGroupID IN (Select AccountsGroupID From AccountsGroup Where AccountsGroupID In (16,17) or UnderGroupID IN(16,17))  Order By AccountName")
         While rs.EOF = False
             Balance = 0
-            If IIf(rs!OpBal Is NULL, 0, rs!OpBal) <> 0 Then
+            If IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal) <> 0 Then
                 Dim product = New Dictionary(Of String, Object)()
 
                 product("vi") = 0
                 product("vid") = 0
                 product("companyid") = GetSeverCompanyID
                 product("tt") = ""
-                product("ai") = IIf(rs!AccountID Is NULL, 0, rs!AccountID)
+                product("ai") = IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID)
                 product("an") = CleanLicString(rs!AccountName) & ""
                 If rs!DC = "D" Then
                     product("amt") = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal)
@@ -631,7 +631,7 @@ Public Class Form1
 
             Dim product = New Dictionary(Of String, Object)()
             product("companyid") = Val(GetSeverCompanyID)
-            product("cid") = IIf(Rs!CrateTypeID Is NULL, 0, Rs!CrateTypeID)
+            product("cid") = IIf(Rs!CrateTypeID Is DBNull.Value, 0, Rs!CrateTypeID)
             product("cn") = CleanLicString(Rs!CrateTypeName) & ""
             person.Add(product)
             Rs.MoveNext()
@@ -680,15 +680,15 @@ Public Class Form1
             Dim product = New Dictionary(Of String, Object)()
             product("companyid") = GetSeverCompanyID
             product("dt") = Format(dt, "dd-MM-yyyy")
-            product("ai") = IIf(Rs!AccountID Is NULL, 0, Rs!AccountID)
+            product("ai") = IIf(Rs!AccountID Is DBNull.Value, 0, Rs!AccountID)
             product("an") = CleanLicString(Rs!AccountName) & ""
-            product("ng") = IIf(Rs!Nug1 Is NULL, 0, Rs!Nug1)
-            product("wt") = IIf(Rs!Weight1 Is NULL, 0, Rs!Weight1)
-            product("ba") = IIf(Rs!Basic Is NULL, 0, Rs!Basic)
+            product("ng") = IIf(Rs!Nug1 Is DBNull.Value, 0, Rs!Nug1)
+            product("wt") = IIf(Rs!Weight1 Is DBNull.Value, 0, Rs!Weight1)
+            product("ba") = IIf(Rs!Basic Is DBNull.Value, 0, Rs!Basic)
             ' ea is the sum of the commission, market, RDF, CSC and labour totals, with each Null
             ' counted as 0. For example, 100+20+5+3+12 = 140.
-            product("ea") = IIf(Rs!a Is NULL, 0, Rs!a) + IIf(Rs!b Is NULL, 0, Rs!b) + IIf(Rs!c Is NULL, 0, Rs!c) + IIf(Rs!d Is NULL, 0, Rs!d) + IIf(Rs!e Is NULL, 0, Rs!e)
-            product("na") = IIf(Rs!Subtotal1 Is NULL, 0, Rs!Subtotal1)
+            product("ea") = IIf(Rs!a Is DBNull.Value, 0, Rs!a) + IIf(Rs!b Is DBNull.Value, 0, Rs!b) + IIf(Rs!c Is DBNull.Value, 0, Rs!c) + IIf(Rs!d Is DBNull.Value, 0, Rs!d) + IIf(Rs!e Is DBNull.Value, 0, Rs!e)
+            product("na") = IIf(Rs!Subtotal1 Is DBNull.Value, 0, Rs!Subtotal1)
             person.Add(product)
             Rs.MoveNext()
         Loop
@@ -712,7 +712,7 @@ Public Class Form1
         While Rs.EOF = False
             Dim product = New Dictionary(Of String, Object)()
             product("companyid") = GetSeverCompanyID
-            product("id") = IIf(Rs!ItemID Is NULL, 0, Rs!ItemID)
+            product("id") = IIf(Rs!ItemID Is DBNull.Value, 0, Rs!ItemID)
             product("in") = CleanLicString(Rs!ItemName) & ""
             person.Add(product)
             Rs.MoveNext()
@@ -737,7 +737,7 @@ Public Class Form1
         While Rs.EOF = False
             ' Skips lots whose summed NugBalance rounds to 0.00 at two decimals. For example,
             ' 0.004 is dropped and 0.5 is kept.
-            If Format(IIf(Rs!Nug1 Is NULL, 0, Rs!Nug1), "0.00") <> "0.00" Then
+            If Format(IIf(Rs!Nug1 Is DBNull.Value, 0, Rs!Nug1), "0.00") <> "0.00" Then
                 Dim product = New Dictionary(Of String, Object)()
                 product("companyid") = GetSeverCompanyID
                 product("dt") = Format(Rs!EntryDate, "dd-MM-yyyy")
@@ -746,7 +746,7 @@ Public Class Form1
                 product("sn") = CleanLicString(Rs!StoreName) & ""
                 product("in") = CleanLicString(Rs!ItemName) & ""
                 product("lt") = CleanLicString(Rs!LotNo) & ""
-                product("nb") = IIf(Rs!Nug1 Is NULL, 0, Rs!Nug1)
+                product("nb") = IIf(Rs!Nug1 Is DBNull.Value, 0, Rs!Nug1)
                 person.Add(product)
             End If
             Rs.MoveNext()

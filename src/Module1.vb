@@ -8,9 +8,6 @@ Module Module1
     ''' <summary>The settings database Printing.mdb beside the program.</summary>
     Public cnDAOPrinting As DAO.Database
 
-    ''' <summary>What a Null field reads as, so that rs!X Is NULL is True exactly for a Null field.</summary>
-    Public ReadOnly NULL As Object = DBNull.Value
-
     ''' <summary>
     ''' Gives "" for Null or Nothing, else the text without the single quotes, double quotes and
     ''' backslashes that break the server's handling of a value. Example: Ram's "A" gives Rams A.
