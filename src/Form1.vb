@@ -191,19 +191,16 @@ Public Class Form1
 
     Public Function SyncAccount()
 
-        Dim ClosingBalance As String
         ' Must run before the account query below, since amount1 and amount2 are read from the
         ' values it writes.
         GetTempAccBal()
 
         Dim Rs As Recordset
-        Dim RsBal As Recordset
         Dim Amt1 As Double
 
         Dim TotalAmt As Double = 0
         Dim rs1 As Recordset
 
-        Dim AccBal As Double
         Dim jsonData As String
         Dim person As New List(Of Dictionary(Of String, Object))
 
@@ -287,8 +284,6 @@ Public Class Form1
     ''' restarts at 0 for each account and follows CrateID order.
     ''' </summary>
     Public Function SyncCrateEntry()
-
-        Dim ClosingBalance As String
 
         Dim Rs As Recordset
         Dim rsBal As Recordset
@@ -553,11 +548,9 @@ Public Class Form1
         Dim PostDataUrl As String
         Dim response As String
         Dim rs As Recordset
-        Dim Balance As Double = 0
 
         rs = cnDAO.OpenRecordset("Select * from Account Where AccountsGroupID IN (Select AccountsGroupID From AccountsGroup Where AccountsGroupID In (16,17) or UnderGroupID IN(16,17))  Order By AccountName")
         While rs.EOF = False
-            Balance = 0
             If IIf(rs!OpBal Is DBNull.Value, 0, rs!OpBal) <> 0 Then
                 Dim product = New Dictionary(Of String, Object)()
 
@@ -576,7 +569,6 @@ Public Class Form1
                     ' Not formatted to two decimals, unlike the running balances. For example,
                     ' 1500 gives "1500 Dr.".
                     product("bal1") = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal) & " Dr."
-                    Balance = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal)
                 Else
                     product("amt") = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal)
                     ' Credit openings send a negative amt1 but a positive amt and bal, matching
@@ -586,7 +578,6 @@ Public Class Form1
                     product("dr") = 0
                     product("bal") = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal)
                     product("bal1") = IIf(IsDBNull(rs!OpBal), 0, rs!OpBal) & " Cr."
-                    Balance = -(IIf(IsDBNull(rs!OpBal), 0, rs!OpBal))
                 End If
                 product("dc") = rs!DC & ""
                 product("ot5") = ""
