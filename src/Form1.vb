@@ -62,7 +62,7 @@ Public Class Form1
                 AccBal = IIf(rs!OpBal1 Is DBNull.Value, 0, rs!OpBal1) + IIf(rsBal!A Is DBNull.Value, 0, rsBal!A)
             End If
             rsBal.Close()
-            cnDAO.Execute("Update Account Set Amount1=" & Val(AccBal) & " Where AccountID=" & IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID) & "")
+            cnDAO.Execute("Update Account Set Amount1=" & AccBal & " Where AccountID=" & IIf(rs!AccountID Is DBNull.Value, 0, rs!AccountID) & "")
             rs.MoveNext()
         End While
         rs.Close()
@@ -336,10 +336,10 @@ Public Class Form1
                 ' balances 10 and 6, both "Rec.". A zero balance is labelled "Iss.".
                 If Balance > 0 Then
                     product("bal") = Balance
-                    product("bal1") = CStr(Balance) & " Rec."
+                    product("bal1") = Balance & " Rec."
                 Else
                     product("bal") = -Balance
-                    product("bal1") = CStr(-Balance) & " Iss."
+                    product("bal1") = -Balance & " Iss."
                 End If
 
                 person.Add(product)
@@ -421,7 +421,7 @@ Public Class Form1
 
                 If rs1!DC = "D" Then
 
-                    Balance = Val(Balance) + IIf(IsDBNull(rs1!A), 0, rs1!A)
+                    Balance = Balance + IIf(IsDBNull(rs1!A), 0, rs1!A)
                     product("dr") = (IIf(IsDBNull(rs1!A), 0, rs1!A))
                     product("cr") = 0
                     product("amt1") = (IIf(IsDBNull(rs1!A), 0, rs1!A))
@@ -429,19 +429,19 @@ Public Class Form1
                 Else
                     product("cr") = (IIf(IsDBNull(rs1!A), 0, rs1!A))
                     product("dr") = 0
-                    Balance = Val(Balance) - IIf(IsDBNull(rs1!A), 0, rs1!A)
+                    Balance = Balance - IIf(IsDBNull(rs1!A), 0, rs1!A)
                     ' amt1 is signed here: debit positive, credit negative. The per-entry ledger
                     ' instead sends the stored Amount1 column.
                     product("amt1") = -(Val(IIf(IsDBNull(rs1!A), 0, rs1!A)))
                 End If
 
                 ' A zero balance is shown as "0.00 Cr.".
-                If Val(Balance) > 0 Then
-                    product("bal") = Val(Balance)
-                    product("bal1") = Format(Val(Balance), "0.00") + " Dr."
+                If Balance > 0 Then
+                    product("bal") = Balance
+                    product("bal1") = Format(Balance, "0.00") + " Dr."
                 Else
-                    product("bal") = -Val(Balance)
-                    product("bal1") = Format(-Val(Balance), "0.00") + " Cr."
+                    product("bal") = -Balance
+                    product("bal1") = Format(-Balance, "0.00") + " Cr."
                 End If
 
                 person.Add(product)
@@ -504,21 +504,21 @@ Public Class Form1
                 product("amt1") = IIf(IsDBNull(rs1!Amount1), 0, rs1!Amount1)
                 If rs1!DC = "D" Then
 
-                    Balance = Val(Balance) + IIf(IsDBNull(rs1!Amount), 0, rs1!Amount)
+                    Balance = Balance + IIf(IsDBNull(rs1!Amount), 0, rs1!Amount)
                     product("dr") = (IIf(IsDBNull(rs1!Amount), 0, rs1!Amount))
                     product("cr") = 0
                 Else
                     product("cr") = (IIf(IsDBNull(rs1!Amount), 0, rs1!Amount))
                     product("dr") = 0
-                    Balance = Val(Balance) - IIf(IsDBNull(rs1!Amount), 0, rs1!Amount)
+                    Balance = Balance - IIf(IsDBNull(rs1!Amount), 0, rs1!Amount)
                 End If
 
-                If Val(Balance) > 0 Then
-                    product("bal") = Val(Balance)
-                    product("bal1") = Format(Val(Balance), "0.00") + " Dr."
+                If Balance > 0 Then
+                    product("bal") = Balance
+                    product("bal1") = Format(Balance, "0.00") + " Dr."
                 Else
-                    product("bal") = -Val(Balance)
-                    product("bal1") = Format(-Val(Balance), "0.00") + " Cr."
+                    product("bal") = -Balance
+                    product("bal1") = Format(-Balance, "0.00") + " Cr."
                 End If
 
                 person.Add(product)
